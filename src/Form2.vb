@@ -327,8 +327,10 @@ Public Class Form2
             End If
         End If
         ' This runs for every message, so once a run finishes normally with the box ticked, the
-        ' form closes at the next message; cancelled or failed runs stay open.
+        ' form closes at the next message; cancelled or failed runs stay open. The box is cleared
+        ' first, because Close sends WM_CLOSE back through here.
         If cbAutoClose.Checked And m_iAppStatus = EAPP_STATUS.NORMAL_FINISH Then
+            cbAutoClose.Checked = False
             Me.Close()
         End If
 

@@ -3,19 +3,38 @@
 ''' <summary>Runs WinForms code as the program does, and puts back what a test changed.</summary>
 Friend Module Ui
 
-    ''' <summary>Runs body on a new STA thread and rethrows what it throws.</summary>
-    Sub Run(ByVal body As Action)
-        Dim failure As Exception = Nothing
+    Private ReadOnly s_ui As Control = StartUiThread()
+
+    ''' <summary>
+    ''' Starts the one STA thread that pumps messages for all the tests, as the program's main thread
+    ''' does: WinForms posts WebClient's events to the thread that made the first control.
+    ''' </summary>
+    Private Function StartUiThread() As Control
+        Dim ready As New Threading.ManualResetEvent(False)
+        Dim ui As Control = Nothing
         Dim t As New Threading.Thread(Sub()
-                                          Try
-                                              body()
-                                          Catch ex As Exception
-                                              failure = ex
-                                          End Try
+                                          ui = New Control()
+                                          ui.CreateControl()
+                                          ready.Set()
+                                          Application.Run()
                                       End Sub)
+        t.IsBackground = True
         t.SetApartmentState(Threading.ApartmentState.STA)
         t.Start()
-        t.Join()
+        ready.WaitOne()
+        Return ui
+    End Function
+
+    ''' <summary>Runs body on the UI thread and rethrows what it throws.</summary>
+    Sub Run(ByVal body As Action)
+        Dim failure As Exception = Nothing
+        s_ui.Invoke(Sub()
+                        Try
+                            body()
+                        Catch ex As Exception
+                            failure = ex
+                        End Try
+                    End Sub)
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
     End Sub
 
@@ -30,6 +49,33 @@ Friend Module Ui
                 End Using
             End Sub)
     End Sub
+
+    ''' <summary>Serves folder as the list servers and the tool site (stubs/StubServer) for the length of body.</summary>
+    Sub WithSite(ByVal folder As String, ByVal body As Action)
+        Dim listener As Net.HttpListener = Global.StubServer.StubServer.Start(folder, 18089)
+        Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:18089/")
+        Try
+            body()
+        Finally
+            Net.WebRequest.DefaultWebProxy = Nothing
+            listener.Close()
+        End Try
+    End Sub
+
+    ''' <summary>Writes the list file of listUrl into site as the servers hold it, in Shift-JIS, and returns its folder.</summary>
+    Function WriteList(ByVal site As String, ByVal listUrl As String, ByVal ParamArray lines() As String) As String
+        Dim url As New Uri(listUrl)
+        Dim folder As String = IO.Path.Combine(site, url.Host, IO.Path.GetDirectoryName(url.AbsolutePath.TrimStart("/"c)))
+        IO.Directory.CreateDirectory(folder)
+        IO.File.WriteAllLines(IO.Path.Combine(folder, IO.Path.GetFileName(url.AbsolutePath)), lines, Text.Encoding.GetEncoding(932))
+        Return folder
+    End Function
+
+    Function NewFolder() As String
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
+        IO.Directory.CreateDirectory(folder)
+        Return folder
+    End Function
 
     ''' <summary>Sets the three saved folders for the length of body, then puts the old ones back.</summary>
     Sub WithSettings(ByVal tf2 As String, ByVal l4d As String, ByVal l4d2 As String, ByVal body As Action)
