@@ -59,6 +59,7 @@ Public Class DownloadTests
         Assert.Equal("sample map tf2_03" & vbLf, File.ReadAllText(Path.Combine(game, "tf/maps/tf2_03_b.bsp")))
         Assert.False(File.Exists(Path.Combine(game, "tf/maps/tf2_03_b.bsp.7z")))
 
+        ' The archives are gone by now: their extracted names count as done.
         Using user As New Answerer()
             Download(SampleSites, game)
             Assert.Equal(6, CountOf(user.Log, " - SKIP"))
@@ -109,21 +110,6 @@ Public Class DownloadTests
         End Using
         Assert.True(File.Exists(Path.Combine(game, "good.txt")))
         Assert.False(File.Exists(Path.Combine(game, "../outside.txt")))
-    End Sub
-
-    <Fact>
-    Public Sub FileThatIsThereIsSkippedAlsoWhereOnlyTheArchivesExtractedNameIs()
-        Dim site As String = NewFolder(), game As String = NewFolder()
-        Directory.CreateDirectory(Path.Combine(game, "maps"))
-        File.WriteAllText(Path.Combine(game, "plain.txt"), "")
-        File.WriteAllText(Path.Combine(game, "maps/x.bsp"), "")
-        WriteList(site, TF2(0).ListUrl, "2010/05/01" & vbTab & "plain.txt", "2010/05/01" & vbTab & "maps/x.bsp.zip")
-        WriteList(site, TF2(1).ListUrl)
-        Using user As New Answerer()
-            Download(site, game)
-            Assert.Equal(2, CountOf(user.Log, " - SKIP"))
-            Assert.Contains("アップデート完了", user.Log)
-        End Using
     End Sub
 
     <Fact>
