@@ -81,6 +81,16 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub ToolSiteLinkHandsTheSiteToProcessStart()
+        WithForm1(Sub(f)
+                      ' Mono's Process.Start can't open a URL here and throws: that the click gets there is what shows.
+                      Dim click As Reflection.MethodInfo = GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                      Dim ex As Exception = Assert.Throws(Of Reflection.TargetInvocationException)(Function() click.Invoke(f.lbNoob93Link, {EventArgs.Empty}))
+                      Assert.IsType(Of ComponentModel.Win32Exception)(ex.InnerException)
+                  End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ServerConfigHasNoServersForAnUnknownGameAndNothingForAnUnknownName()
         Assert.Equal(0, New ServerConfig(GAME.KF).Count)
         Dim tf2 As New ServerConfig(GAME.TF2)
