@@ -24,7 +24,7 @@ Partial Public Class Form1
             End Using
             
             Dim local_version As String = My.Application.Info.Version.ToString()
-            If CInt(serverfile.Replace(".", "")) > CInt(local_version.Replace(".", "")) Then
+            If New Version(serverfile) > New Version(local_version) Then
                 Dim result As DialogResult =  MessageBox.Show( _
     "最新バージョン" & serverfile & "がダウンロードできます。ダウンロードサイトへ移動しますか？", _
     "最新バージョンの確認", _
@@ -184,11 +184,20 @@ Partial Public Class Form1
     Private Sub selGame_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles selGame.SelectedIndexChanged
         Dim _assembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
 
-        ' Removes the previous game's check boxes, and also the designer's CheckBox1.
+        ' Removes the previous game's check boxes, and also the designer's CheckBox1. Clear does
+        ' not dispose them, so the boxes and their menus are disposed after it.
+        Dim oldControls(GroupBox1.Controls.Count - 1) As Control
+        GroupBox1.Controls.CopyTo(oldControls, 0)
         GroupBox1.Controls.Clear()
+        For Each Ctrl As Control In oldControls
+            If Not Ctrl.ContextMenuStrip Is Nothing Then Ctrl.ContextMenuStrip.Dispose()
+            Ctrl.Dispose()
+        Next
 
         Dim _sc As ServerConfig = Nothing
 
+        ' The previous game's picture is released before the next one replaces it.
+        If Not PictureBox1.Image Is Nothing Then PictureBox1.Image.Dispose()
         Select Case selGame.Text
             Case "Team Fortress 2"
                 _SelectedGame = "Team Fortress 2"

@@ -89,12 +89,12 @@ Public Class Form2
     ''' <param name="strIndexUrl">インデックスURL</param>
     Private Sub GetFile(ByVal strIndexUrl As String)
         Dim strIndexFilename As String = ""
+        Dim downloadClient As WebClient = Nothing
 
         Try
             ' インデックスファイルを取得する
             Dim strBaseUrl As String
             Dim strLine() As String
-            Dim downloadClient As WebClient
             Dim strLine1 As String
             Dim dateFlagment As Date
             Dim Filename As String
@@ -262,9 +262,17 @@ Public Class Form2
                                     Throw New ApplicationException("処理を中断しました。")
                                 End If
                             End While
+                            Dim iExitCode As Integer = objProcess.ExitCode
                             objProcess.Close()
                             objProcess.Dispose()
                             objProcess = Nothing
+
+                            ' A failed extraction keeps the archive and skips only this file.
+                            If iExitCode <> 0 Then
+                                Me.Invoke(m_objSetProgressUnit, New Object() {0, ProgressBarStyle.Continuous})
+                                Me.Invoke(m_objWriteMessage, New Object() {Color.Red, " - ERROR(圧縮ファイルを解凍できませんでした。)" & vbCrLf})
+                                Continue While
+                            End If
 
                             ' The archive is removed after extraction, so later runs detect
                             ' completion by the extracted name.
@@ -281,10 +289,12 @@ Public Class Form2
                 objStreamReader.Close()
             End Using
         Catch ex As Exception
-            ' Any error here ends only this server; Finally still deletes the index file.
+            ' Any error here ends only this server; Finally still releases the web client and
+            ' deletes the index file.
             Me.Invoke(m_objWriteMessage, New Object() {Color.Red, " - ERROR(" & ex.Message & ")" & vbCrLf})
             Exit Sub
         Finally
+            If Not downloadClient Is Nothing Then downloadClient.Dispose()
             File.Delete(Form1.Form1Instance.txtBaseDir.Text & strIndexFilename)
         End Try
     End Sub
@@ -353,9 +363,12 @@ Public Class Form2
     End Sub
 
     Private Sub downloadClient_DownloadFileCompleted(ByVal sender As Object, ByVal e As AsyncCompletedEventArgs)
-        ' Once a stop has been requested, results are not logged and m_iDownLoadStatus is left
-        ' unchanged.
-        If Not m_iAppStatus = EAPP_STATUS.DOWNLOAD Then Exit Sub
+        ' Once a stop has been requested, results are not logged and the download counts as
+        ' failed, so the list file's wait loop ends.
+        If Not m_iAppStatus = EAPP_STATUS.DOWNLOAD Then
+            m_iDownLoadStatus = EDOWNLOAD_STATUS.ERROREND
+            Exit Sub
+        End If
         If Not e.Error Is Nothing Then
             Me.Invoke(m_objWriteMessage, New Object() {Color.Red, " - ERROR(" & e.Error.Message & ")" & vbCrLf})
             m_iDownLoadStatus = EDOWNLOAD_STATUS.ERROREND

@@ -93,6 +93,40 @@ Public Class DownloadTests
     End Sub
 
     <Fact>
+    Public Sub CancelWhileAListIsFetchedEndsTheRun()
+        Dim site As String = NewFolder(), game As String = NewFolder()
+        WriteList(site, TF2(0).ListUrl, "2010/05/01" & vbTab & "new/1.txt")
+        File.WriteAllText(Path.Combine(WriteList(site, TF2(1).ListUrl, "2010/05/01" & vbTab & "2.txt"), "2.txt"), "2")
+        Dim pressed As Boolean = False
+        ' The question about new\ holds the run, so the press comes as the second list is fetched at the latest.
+        Using user As New Answerer(DialogResult.Cancel)
+            user.WhileRunning = Sub(f2)
+                                    If pressed Then Return
+                                    pressed = True
+                                    AddHandler f2.txtLog.TextChanged, Sub() If f2.txtLog.Text.EndsWith("取得中") Then f2.btnButton.PerformClick()
+                                End Sub
+            Download(site, game)
+            Assert.Contains("取得中このサーバーからの処理をスキップします", user.Log)
+        End Using
+        Assert.False(File.Exists(Path.Combine(game, "2.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub ArchiveThatCannotBeExtractedIsKeptAndTheListGoesOn()
+        Dim site As String = NewFolder(), game As String = NewFolder()
+        Dim folder As String = WriteList(site, TF2(0).ListUrl, "2010/05/01" & vbTab & "bad.bsp.zip", "2010/05/01" & vbTab & "good.txt")
+        File.WriteAllText(Path.Combine(folder, "bad.bsp.zip"), "not an archive")
+        File.WriteAllText(Path.Combine(folder, "good.txt"), "good")
+        WriteList(site, TF2(1).ListUrl)
+        Using user As New Answerer()
+            Download(site, game)
+            Assert.Contains("圧縮ファイルを解凍中 - ERROR(", user.Log)
+        End Using
+        Assert.True(File.Exists(Path.Combine(game, "bad.bsp.zip")))
+        Assert.True(File.Exists(Path.Combine(game, "good.txt")))
+    End Sub
+
+    <Fact>
     Public Sub TickedBoxClosesTheWindowAfterARunThatFinishedNormally()
         Dim user As Answerer = DownloadSamples(Sub(f2) f2.cbAutoClose.Checked = True)
         Assert.Contains("アップデート完了", user.Log)
