@@ -184,8 +184,8 @@ Partial Public Class Form1
     Private Sub selGame_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles selGame.SelectedIndexChanged
         Dim _assembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
 
-        ' Removes the previous game's check boxes, and also the designer's CheckBox1. Clear does
-        ' not dispose them, so the boxes and their menus are disposed after it.
+        ' Removes the previous game's check boxes, and also the designer's CheckBox1.
+        ' Clear does not dispose them, so the boxes and their menus are disposed after it.
         Dim oldControls(GroupBox1.Controls.Count - 1) As Control
         GroupBox1.Controls.CopyTo(oldControls, 0)
         GroupBox1.Controls.Clear()

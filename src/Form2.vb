@@ -289,8 +289,7 @@ Public Class Form2
                 objStreamReader.Close()
             End Using
         Catch ex As Exception
-            ' Any error here ends only this server; Finally still releases the web client and
-            ' deletes the index file.
+            ' Any error here ends only this server; Finally still deletes the index file.
             Me.Invoke(m_objWriteMessage, New Object() {Color.Red, " - ERROR(" & ex.Message & ")" & vbCrLf})
             Exit Sub
         Finally
