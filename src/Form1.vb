@@ -16,17 +16,16 @@ Partial Public Class Form1
     Private Sub MainForm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         '最新バージョン確認
         Try
-            Dim version_info_path As String = Application.StartupPath & "\version_info.txt"
-            Dim serverfile As String = ""
+            Dim server_version As String = ""
             
             Using wc As New WebClient()
-                serverfile = wc.DownloadString(New Uri(VERSION_INFO_URL))
+                server_version = wc.DownloadString(New Uri(VERSION_INFO_URL))
             End Using
             
             Dim local_version As String = My.Application.Info.Version.ToString()
-            If New Version(serverfile) > New Version(local_version) Then
+            If New Version(server_version) > New Version(local_version) Then
                 Dim result As DialogResult =  MessageBox.Show( _
-    "最新バージョン" & serverfile & "がダウンロードできます。ダウンロードサイトへ移動しますか？", _
+    "最新バージョン" & server_version & "がダウンロードできます。ダウンロードサイトへ移動しますか？", _
     "最新バージョンの確認", _
     MessageBoxButtons.YesNo)
                 If result = System.Windows.Forms.DialogResult.Yes Then
@@ -142,10 +141,6 @@ Partial Public Class Form1
 
         fbd.Description = "対象のゲームがインストールされているフォルダを選択してください。"
       
-        If Not String.IsNullOrEmpty(txtBaseDir.Text) Then
-            fbd.SelectedPath = txtBaseDir.Text
-        End If
-
         If Not String.IsNullOrEmpty(txtBaseDir.Text) Then
             fbd.SelectedPath = txtBaseDir.Text
         End If
