@@ -19,7 +19,7 @@ Partial Class Form1
 	
 	Friend WithEvents btnUpdate As System.Windows.Forms.Button
 	Friend WithEvents txtBaseDir As System.Windows.Forms.TextBox
-	Friend WithEvents btnTF2 As System.Windows.Forms.Button
+	Friend WithEvents btnBrowse As System.Windows.Forms.Button
 	Friend WithEvents Label1 As System.Windows.Forms.Label
 	Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
 	Friend WithEvents selGame As System.Windows.Forms.ComboBox
@@ -36,7 +36,7 @@ Partial Class Form1
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Form1))
         Me.btnUpdate = New System.Windows.Forms.Button
         Me.txtBaseDir = New System.Windows.Forms.TextBox
-        Me.btnTF2 = New System.Windows.Forms.Button
+        Me.btnBrowse = New System.Windows.Forms.Button
         Me.Label1 = New System.Windows.Forms.Label
         Me.GroupBox1 = New System.Windows.Forms.GroupBox
         Me.CheckBox1 = New System.Windows.Forms.CheckBox
@@ -66,14 +66,14 @@ Partial Class Form1
         Me.txtBaseDir.Size = New System.Drawing.Size(372, 19)
         Me.txtBaseDir.TabIndex = 1
         '
-        'btnTF2
+        'btnBrowse
         '
-        Me.btnTF2.Location = New System.Drawing.Point(393, 74)
-        Me.btnTF2.Name = "btnTF2"
-        Me.btnTF2.Size = New System.Drawing.Size(45, 23)
-        Me.btnTF2.TabIndex = 2
-        Me.btnTF2.Text = "参照..."
-        Me.btnTF2.UseVisualStyleBackColor = True
+        Me.btnBrowse.Location = New System.Drawing.Point(393, 74)
+        Me.btnBrowse.Name = "btnBrowse"
+        Me.btnBrowse.Size = New System.Drawing.Size(45, 23)
+        Me.btnBrowse.TabIndex = 2
+        Me.btnBrowse.Text = "参照..."
+        Me.btnBrowse.UseVisualStyleBackColor = True
         '
         'Label1
         '
@@ -167,7 +167,7 @@ Partial Class Form1
         Me.Controls.Add(Me.selGame)
         Me.Controls.Add(Me.GroupBox1)
         Me.Controls.Add(Me.Label1)
-        Me.Controls.Add(Me.btnTF2)
+        Me.Controls.Add(Me.btnBrowse)
         Me.Controls.Add(Me.txtBaseDir)
         Me.Controls.Add(Me.btnUpdate)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle

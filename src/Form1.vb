@@ -136,7 +136,7 @@ Partial Public Class Form1
         frm2.Dispose()
     End Sub
     
-    Private Sub btnTF2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnTF2.Click
+    Private Sub btnBrowse_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnBrowse.Click
         Dim fbd As New FolderBrowserDialog()
 
         fbd.Description = "対象のゲームがインストールされているフォルダを選択してください。"
@@ -244,7 +244,7 @@ Partial Public Class Form1
             
             GroupBox1.Controls.Add(cb)
             ' Every strip shares one handler, which uses the item text to choose the action.
-            AddHandler contextMenuStrip1.ItemClicked, AddressOf ContextMenuStrip1_Opening
+            AddHandler contextMenuStrip1.ItemClicked, AddressOf ContextMenuStrip1_ItemClicked
         Next
 
         Me.txtBaseDir.Text = GetInstallDir(Me.selGame.Text)
@@ -254,7 +254,7 @@ Partial Public Class Form1
         Diagnostics.Process.Start("http://toolsite.example/")
     End Sub
     
-    Public Sub ContextMenuStrip1_Opening(ByVal sender As Object, ByVal e As ToolStripItemClickedEventArgs)
+    Public Sub ContextMenuStrip1_ItemClicked(ByVal sender As Object, ByVal e As ToolStripItemClickedEventArgs)
         Dim cms As ContextMenuStrip = DirectCast(sender, ContextMenuStrip)
 
         ' The Select Case matches the menu text, so these strings must stay the same as the ones
