@@ -32,7 +32,7 @@ Public Class Form2
         m_objSetProgressTotal = New SetProgressTotalDelegate(AddressOf SetProgressTotal)
         Dim objChangeButton As ChangeButtonDelegate = AddressOf ChangeButton
 
-        Dim objIniFile As New ServerConfig(Form1.SelectedGame)
+        Dim objServerConfig As New ServerConfig(Form1.SelectedGame)
 
         Try
             Me.Invoke(m_objWriteMessage, New Object() {Color.Green, "アップデート開始" & vbCrLf})
@@ -57,7 +57,7 @@ Public Class Form2
                     If objCheckBox.Checked And Not (m_iAppStatus = EAPP_STATUS.WAIT_STOP) Then
                         Me.Invoke(m_objWriteMessage, New Object() {Color.Black, objCheckBox.Text & "に接続中" & vbCrLf})
                         ' Each server checkbox's Name is the key into ServerConfig.
-                        GetFile(objIniFile(objCheckBox.Name).ListUrl)
+                        GetFile(objServerConfig(objCheckBox.Name).ListUrl)
                         iCounter += 1
                     End If
                     Me.Invoke(m_objSetProgressTotal, New Object() {CInt(iCounter / iTotal * 100)})
@@ -95,10 +95,10 @@ Public Class Form2
             ' インデックスファイルを取得する
             Dim strBaseUrl As String
             Dim strLine() As String
-            Dim strLine1 As String
-            Dim dateFlagment As Date
+            Dim strSkipDir As String
+            Dim dateCreationTime As Date
             Dim Filename As String
-            Dim TempFilepath As String
+            Dim strFileUrl As String
             Dim strCreateSevenZipFilename As String
             Dim strBaseDir As String
 
@@ -137,9 +137,9 @@ Public Class Form2
 
             Using objStreamReader As StreamReader = _
                 New StreamReader(Form1.Form1Instance.txtBaseDir.Text & strIndexFilename, System.Text.Encoding.GetEncoding(932))
-                ' strLine1 holds the last folder the user chose not to create, so later entries in
+                ' strSkipDir holds the last folder the user chose not to create, so later entries in
                 ' that folder are skipped without asking again until another folder is declined.
-                strLine1 = "\\\\\\\"
+                strSkipDir = "\\\\\\\"
 
                 While objStreamReader.Peek > -1
                     If m_iAppStatus = EAPP_STATUS.WAIT_STOP Then
@@ -163,7 +163,7 @@ Public Class Form2
 
                     ' This date becomes the creation time of the resulting file, the extracted
                     ' name for archives.
-                    dateFlagment = CType(strLine(0), Date)
+                    dateCreationTime = CType(strLine(0), Date)
                     Filename = Form1.Form1Instance.txtBaseDir.Text.TrimEnd("\"c) & "\" & strLine(1).Trim("/"c).Replace("/"c, "\"c)
                     Dim strRootDir As String = Path.GetFullPath(Form1.Form1Instance.txtBaseDir.Text.TrimEnd("\"c) & "\")
                     ' The resolved path must stay inside the base folder, so an entry such as
@@ -172,16 +172,16 @@ Public Class Form2
                     If Not Path.GetFullPath(Filename).StartsWith(strRootDir, StringComparison.OrdinalIgnoreCase) Then
                         Throw New ApplicationException("ファイルリストの形式が不正です。")
                     End If
-                    TempFilepath = strBaseUrl & "/" & strLine(1).Trim(CType("/", Char()))
+                    strFileUrl = strBaseUrl & "/" & strLine(1).Trim(CType("/", Char()))
                     strBaseDir = Filename.Substring(0, Filename.LastIndexOf("\"c))
-                    If strLine1 = strBaseDir Then Continue While
+                    If strSkipDir = strBaseDir Then Continue While
 
                     If Directory.Exists(strBaseDir) = False Then
                         Select Case MessageBox.Show("フォルダ " & strBaseDir & " は存在しません。作成してもよろしいですか？", "フォルダ作成の確認", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
                             Case DialogResult.Yes
                                 System.IO.Directory.CreateDirectory(strBaseDir)
                             Case DialogResult.No
-                                strLine1 = strBaseDir
+                                strSkipDir = strBaseDir
                                 Continue While
                             ' Cancel ends only this server's list; the caught exception leaves
                             ' m_iAppStatus unchanged, so the remaining checked servers are still
@@ -219,7 +219,7 @@ Public Class Form2
                     Else
                         ' ダウンロード開始
                         m_iDownLoadStatus = EDOWNLOAD_STATUS.DOWNLOAD
-                        downloadClient.DownloadFileAsync(New Uri(TempFilepath), Filename)
+                        downloadClient.DownloadFileAsync(New Uri(strFileUrl), Filename)
 
                         While m_iDownLoadStatus = EDOWNLOAD_STATUS.DOWNLOAD
                             If m_iAppStatus = EAPP_STATUS.WAIT_STOP Then
@@ -283,7 +283,7 @@ Public Class Form2
                         End If
 
                         ' タイムスタンプの設定
-                        System.IO.File.SetCreationTime(strCreateSevenZipFilename, dateFlagment)
+                        System.IO.File.SetCreationTime(strCreateSevenZipFilename, dateCreationTime)
                     End If
                 End While
                 objStreamReader.Close()
