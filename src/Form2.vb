@@ -19,7 +19,6 @@ Public Class Form2
         ' The update runs on its own thread so the window stays responsive; all control updates go
         ' through Invoke.
         objThread.Start()
-        objThread = Nothing
     End Sub
 
     ''' <summary>更新ダウンロード処理</summary>
@@ -111,7 +110,6 @@ Public Class Form2
             strIndexFilename = strIndexUrl.Substring(strIndexUrl.LastIndexOf("/"c))
             strBaseUrl = strIndexUrl.Substring(0, strIndexUrl.LastIndexOf("/"c))
 
-            downloadClient = Nothing
             If downloadClient Is Nothing Then
                 downloadClient = New WebClient
                 AddHandler downloadClient.DownloadProgressChanged, AddressOf downloadClient_DownloadProgressChanged
@@ -172,7 +170,7 @@ Public Class Form2
                     If Not Path.GetFullPath(Filename).StartsWith(strRootDir, StringComparison.OrdinalIgnoreCase) Then
                         Throw New ApplicationException("ファイルリストの形式が不正です。")
                     End If
-                    strFileUrl = strBaseUrl & "/" & strLine(1).Trim(CType("/", Char()))
+                    strFileUrl = strBaseUrl & "/" & strLine(1).Trim("/"c)
                     strBaseDir = Filename.Substring(0, Filename.LastIndexOf("\"c))
                     If strSkipDir = strBaseDir Then Continue While
 
